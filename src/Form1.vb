@@ -257,28 +257,36 @@ Public Class Form1
                 ' All port settings must be assigned before Open, because the port is configured
                 ' as it opens.
                 overall_status = RS232_CONNECTED_STATUS
-                ' The number is cut from the item text up to "baud". For example, "115200baud":
-                ' InStr finds "baud" at position 7, and Mid(s, 1, 6) gives "115200". New baud
-                ' items must keep this "<digits>baud" form.
-                SerialPort1.BaudRate = Int32.Parse(Mid(RS232BaudBox.SelectedItem, 1, InStr(RS232BaudBox.SelectedItem, "baud") - 1))    'set the baud rate in the serial port
-                SerialPort1.PortName = RS232PortBox.SelectedItem            'set the port name in the serial port
-                If (HandshakeBox.SelectedIndex = 0) Then                    'set up handshaking in the serial port
-                    SerialPort1.Handshake = System.IO.Ports.Handshake.RequestToSend
-                ElseIf (HandshakeBox.SelectedIndex = 1) Then
-                    SerialPort1.Handshake = System.IO.Ports.Handshake.XOnXOff
-                Else
-                    SerialPort1.Handshake = System.IO.Ports.Handshake.None
-                End If
-                SerialPort1.ReadTimeout = 100                               'set the read and write timeouts
-                ' The 100 ms read timeout is also the silence gap that ends the RS232 reply loop
-                ' in send_command.
-                SerialPort1.WriteTimeout = 100                              'open the port and set DTR to high
-                SerialPort1.DtrEnable = True
-                SerialPort1.Open()
+                Try
+                    ' The number is cut from the item text up to "baud". For example, "115200baud":
+                    ' InStr finds "baud" at position 7, and Mid(s, 1, 6) gives "115200". New baud
+                    ' items must keep this "<digits>baud" form.
+                    SerialPort1.BaudRate = Int32.Parse(Mid(RS232BaudBox.SelectedItem, 1, InStr(RS232BaudBox.SelectedItem, "baud") - 1))    'set the baud rate in the serial port
+                    SerialPort1.PortName = RS232PortBox.SelectedItem            'set the port name in the serial port
+                    If (HandshakeBox.SelectedIndex = 0) Then                    'set up handshaking in the serial port
+                        SerialPort1.Handshake = System.IO.Ports.Handshake.RequestToSend
+                    ElseIf (HandshakeBox.SelectedIndex = 1) Then
+                        SerialPort1.Handshake = System.IO.Ports.Handshake.XOnXOff
+                    Else
+                        SerialPort1.Handshake = System.IO.Ports.Handshake.None
+                    End If
+                    SerialPort1.ReadTimeout = 100                               'set the read and write timeouts
+                    ' The 100 ms read timeout is also the silence gap that ends the RS232 reply loop
+                    ' in send_command.
+                    SerialPort1.WriteTimeout = 100                              'open the port and set DTR to high
+                    SerialPort1.DtrEnable = True
+                    SerialPort1.Open()
 
-                ConnectButton.Text = "DISCONNECT"                           'set button text and label
-                ConnectStatusText.Text = "Connected"
-                ConnectStatusText.ForeColor = Color.Green
+                    ConnectButton.Text = "DISCONNECT"                           'set button text and label
+                    ConnectStatusText.Text = "Connected"
+                    ConnectStatusText.ForeColor = Color.Green
+                Catch ex As Exception
+                    MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) 'pop up dialog with connection error message
+                    overall_status = NOT_CONNECTED_STATUS
+                    ConnectButton.Text = "CONNECT"
+                    ConnectStatusText.Text = "Connection Failed"
+                    ConnectStatusText.ForeColor = Color.Red
+                End Try
 
             ElseIf (EnetRadioButton.Checked) Then                           'attempt to establish the ethernet connection
 

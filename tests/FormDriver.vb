@@ -41,6 +41,25 @@ Module FormDriver
         IO.File.Delete(path)
     End Sub
 
+    ''' <summary>Runs the action and closes the message box that it shows; returns its caption, or Nothing.</summary>
+    Function MessageShownBy(ByVal action As Action) As String
+        Dim caption As String = Nothing
+        Using closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms
+                                            If Not TypeOf box Is Form1 Then
+                                                caption = box.Text
+                                                box.Close()
+                                                Exit For
+                                            End If
+                                        Next
+                                    End Sub
+            closer.Start()
+            action()
+        End Using
+        Return caption
+    End Function
+
     ''' <summary>Types 127.0.0.1 in the address box, connects, and returns the instrument's end.</summary>
     Function ConnectEthernet(ByVal form As Form1) As TcpClient
         Dim listener As New TcpListener(IPAddress.Loopback, 10733)

@@ -28,6 +28,16 @@ Public Class LinkTests
     End Sub
 
     <Fact>
+    Sub Rs232FailedOpenSaysConnectionFailed()
+        Using form = ShownForm()
+            form.RS232PortBox.SelectedIndex = -1
+            Assert.Equal("Error", MessageShownBy(AddressOf form.ConnectButton.PerformClick))
+            Assert.Equal("Connection Failed", form.ConnectStatusText.Text)
+            Assert.Equal("CONNECT", form.ConnectButton.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Sub Rs232OpensAtChosenBaud()
         Using form = ShownForm()
             form.RS232PortBox.SelectedItem = "/dev/ttyUSB0"

@@ -172,7 +172,7 @@ Public Class Form1
                     Dim response_length As Integer
                     SLAB_CP2110.HidUart_Read(usbdevice, data_array, 10000, response_length)
                     If response_length > 0 Then
-                        ResponseTextBox.Text += System.Text.Encoding.ASCII.GetChars(data_array) + SerialPort1.NewLine
+                        ResponseTextBox.Text += System.Text.Encoding.ASCII.GetChars(data_array, 0, response_length) + SerialPort1.NewLine
                     Else
                         end_of_response = True
                     End If
@@ -478,10 +478,10 @@ Public Class Form1
         ' connect, disabled in disconnect), so enet_socket is set whenever this runs.
         If (overall_status = ENET_CONNECTED_STATUS) And enet_socket.Client.Available Then   'if data is waiting on the ethernet socket
             Dim ethernet_data_array(5000) As Byte                                       'set array to read response streaming from interfaces
-            enet_socket.Client.Receive(ethernet_data_array)
+            Dim response_length As Integer = enet_socket.Client.Receive(ethernet_data_array)
             ' The box is replaced rather than appended to, so it shows only the latest chunk
             ' received (up to 5001 bytes).
-            ResponseTextBox.Text = System.Text.Encoding.ASCII.GetChars(ethernet_data_array)
+            ResponseTextBox.Text = System.Text.Encoding.ASCII.GetChars(ethernet_data_array, 0, response_length)
         End If
 
 

@@ -97,7 +97,7 @@ Public Class LinkTests
             Assert.Equal(1, form.ComboBoxUSB.Items.Count)
             Assert.Equal(0, form.ComboBoxUSB.SelectedIndex)
             Send(form, "MEAS:VOLT?")
-            Assert.Equal("MEAS:VOLT?" & vbLf, form.ResponseTextBox.Text)
+            Assert.Equal("MEAS:VOLT?" & vbLf & vbLf, form.ResponseTextBox.Text)
         End Using
     End Sub
 

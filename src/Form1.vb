@@ -413,7 +413,17 @@ Public Class Form1
             Exit Sub
         End If
 
-        tr = My.Computer.FileSystem.OpenTextFileReader(SendFileNameBox.Text)        'open the file
+        If (overall_status = NOT_CONNECTED_STATUS) Then
+            MessageBox.Show("Not Connected", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)  'check to make sure the interface is connected
+            Exit Sub
+        End If
+
+        Try
+            tr = My.Computer.FileSystem.OpenTextFileReader(SendFileNameBox.Text)    'open the file
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)  'pop up error dialog when the file can't be opened
+            Exit Sub
+        End Try
         SendFileBar.Minimum = 0                                                     'set the file bar parameters; 0->filesize
         SendFileBar.Maximum = My.Computer.FileSystem.GetFileInfo(SendFileNameBox.Text).Length
         SendFileBar.Value = 0
@@ -423,7 +433,7 @@ Public Class Form1
         Try
             Do                                                                      'loop while end of file not reached
                 readln = tr.ReadLine
-                length_counter = readln.Length
+                length_counter = Len(readln)                                        'an empty file gives Nothing, which is 0 long
 
                 ' The Integer length is tested as a Boolean, so blank lines are skipped and do not
                 ' move the bar.
@@ -448,7 +458,8 @@ Public Class Form1
 
                     ' One is added for the line end. For example, "VOLT 5" advances the bar by 7,
                     ' so a file with single-byte line ends fills the bar to exactly the file size.
-                    SendFileBar.Value += (length_counter + 1)                       'increment the file bar according the total characters sent including the line end
+                    ' A last line without a line end would pass the file size, so the bar stops there.
+                    SendFileBar.Value = Math.Min(SendFileBar.Value + length_counter + 1, SendFileBar.Maximum) 'increment the file bar according the total characters sent including the line end
 
                 End If
             Loop While tr.EndOfStream = False

@@ -7,8 +7,22 @@ Public Class FileTests
     Sub SendFileWritesNonBlankLines()
         Using form = ShownForm(), instrument = ConnectEthernet(form)
             SendFile(form, "VOLT 5" & vbLf & vbLf & "CURR 1" & vbLf)
-            Assert.Equal("VOLT 5" & vbLf & "CURR 1" & vbLf, Received(instrument, 14))
+            Assert.Null(MessageShownBy(Sub() SendFile(form, "OUTP ON")))
+            Assert.Equal("VOLT 5" & vbLf & "CURR 1" & vbLf & "OUTP ON" & vbLf, Received(instrument, 22))
             Assert.False(form.SendFileBar.Visible)
+            Assert.Equal("Connected", form.ConnectStatusText.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Sub SendFileNeedsConnectionAndFile()
+        Using form = ShownForm()
+            Assert.Equal("Error", MessageShownBy(Sub() SendFile(form, "VOLT 5" & vbLf)))
+            Assert.Equal("", form.ConnectStatusText.Text)
+        End Using
+        Using form = ShownForm(), instrument = ConnectEthernet(form)
+            Assert.Equal("Error", MessageShownBy(AddressOf form.SendFileButton.PerformClick))
+            Assert.Equal("Connected", form.ConnectStatusText.Text)
         End Using
     End Sub
 

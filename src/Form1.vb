@@ -319,6 +319,7 @@ Public Class Form1
 
                 Catch ex As Exception
                     MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation) 'pop up dialog with connection error message
+                    If (enet_socket IsNot Nothing) Then enet_socket.Close()    'release the socket of the failed attempt
                     overall_status = NOT_CONNECTED_STATUS
                     ConnectButton.Text = "CONNECT"
                     ConnectStatusText.Text = "Connection Failed"
@@ -358,7 +359,13 @@ Public Class Form1
 
                 ' These two ID values must match the ones used in RadioButtonUSB_CheckedChanged,
                 ' so that ComboBoxUSB.SelectedIndex refers to the same device list.
-                SLAB_CP2110.HidUart_Open(usbdevice, ComboBoxUSB.SelectedIndex, &H10C4, &H8835)
+                If (SLAB_CP2110.HidUart_Open(usbdevice, ComboBoxUSB.SelectedIndex, &H10C4, &H8835) <> 0) Then 'a status other than 0 means the device did not open
+                    overall_status = NOT_CONNECTED_STATUS
+                    ConnectButton.Text = "CONNECT"
+                    ConnectStatusText.Text = "Connection Failed"
+                    ConnectStatusText.ForeColor = Color.Red
+                    Exit Sub
+                End If
                 SLAB_CP2110.HidUart_SetUartConfig(usbdevice, 115200, 3, 0, 0, 1)
                 ' The USB read loop in send_command stops on the first read that returns no bytes,
                 ' so these timeouts set how long it waits for a reply.

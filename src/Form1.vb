@@ -109,8 +109,7 @@ Public Class Form1
         Dim end_of_response As Boolean
 
 
-        ' 0 is NOT_CONNECTED_STATUS.
-        If (overall_status = 0) Then
+        If (overall_status = NOT_CONNECTED_STATUS) Then
             MessageBox.Show("Not Connected", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)  'check to make sure the interface is not connected
         ElseIf (SendFileBar.Visible) Then
             MessageBox.Show("Sending File", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)  'check to see if there is already a file being send not being sent
@@ -384,7 +383,7 @@ Public Class Form1
 
     Private Sub SaveResponseButton_Click(sender As Object, e As EventArgs) Handles SaveResponseButton.Click
         ' Saving is allowed only while connected. Disconnecting clears the box anyway.
-        If (overall_status <> 0) Then
+        If (overall_status <> NOT_CONNECTED_STATUS) Then
             OpenFileDialogSave.ShowDialog()
         End If
     End Sub

@@ -80,19 +80,19 @@ Public Class Form1
     End Sub
 
     Private Sub send_usb_line(ByVal cmd_string As String)
-        Dim length_counter1, length_counter2 As Integer
+        Dim length_counter, bytes_written As Integer
         Dim bytearray() As Byte
-        length_counter1 = cmd_string.Length
+        length_counter = cmd_string.Length
 
         ' An empty command sends nothing, not even the LF.
-        If (length_counter1 = 0) Then
+        If (length_counter = 0) Then
             Exit Sub
         End If
 
         ' ASCII encoding turns any non-ASCII character into '?'.
         bytearray = System.Text.Encoding.ASCII.GetBytes(cmd_string + ControlChars.Lf) ' convert the string to a bytearray
         Try                                                        'attempt to send the byte array to the USB device
-            SLAB_CP2110.HidUart_Write(usbdevice, bytearray, bytearray.Length, length_counter2)
+            SLAB_CP2110.HidUart_Write(usbdevice, bytearray, bytearray.Length, bytes_written)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             disconnect()

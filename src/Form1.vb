@@ -333,7 +333,7 @@ Public Class Form1
                 Try
                     ' Board 0 is used, with the primary address from GPIBAddrBox. That box is
                     ' limited to 1-29, so ToByte cannot overflow.
-                    gpib_device = New Device(0, Global.System.Convert.ToByte(GPIBAddrBox.Value)) 'create a new device
+                    gpib_device = New Device(0, Convert.ToByte(GPIBAddrBox.Value)) 'create a new device
                     overall_status = GPIB_CONNECTED_STATUS
                     ConnectButton.Text = "DISCONNECT"                            'if we get here, then no exception was thrown and connection was made
                     ConnectStatusText.Text = "Connected"
